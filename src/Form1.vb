@@ -53,7 +53,12 @@ Public Class Form1
         Timer1.Interval = 30000
         Timer1.Start()
 
-        OCRread()
+        Dim ocrerror As String = OCRread()
+        If ocrerror <> "" Then
+            Timer1.Stop()
+            MessageBox.Show("Zero return" & vbCrLf & ocrerror, "Zero Return****", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End
+        End If
     End Sub
 
     Private Function OCRread() As String
@@ -111,7 +116,7 @@ Public Class Form1
         Try
 
             ' The text holds at most 1000 lines, counting inserted blank lines. An index past 999
-            ' throws, the catch clears the text, and the timer later ends with a timeout.
+            ' throws, and the catch clears the text, shows the error and ends.
             Dim temparray(999) As String
             Dim arrayindex As Integer = 0
             Dim newfilename As String
@@ -153,9 +158,11 @@ Public Class Form1
                 temparray(arrayindex) = temparray(arrayindex).Replace("lVl", "M")
                 temparray(arrayindex) = temparray(arrayindex).Replace("lVI", "M")
                 ' These replacements must stay in this order; "\/" runs last, otherwise "\/\/"
-                ' would become "VV" before it could become "W".
+                ' would become "VV" before it could become "W". "V\/" is a pair whose first half
+                ' was made "V" after the word before.
                 temparray(arrayindex) = temparray(arrayindex).Replace("\/V", "W")
                 temparray(arrayindex) = temparray(arrayindex).Replace("\/\/", "W")
+                temparray(arrayindex) = temparray(arrayindex).Replace("V\/", "W")
                 temparray(arrayindex) = temparray(arrayindex).Replace("\/", "V")
                 lastlineindex = m_words(i).LineIndex
                 lasttop = Math.Min(lasttop, m_words(i).Top)
@@ -193,6 +200,9 @@ Public Class Form1
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ocrtext = ""
+            Timer1.Stop()
+            MessageBox.Show("Zero return" & vbCrLf & ex.Message, "Zero Return****", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End
         End Try
 
     End Sub
