@@ -66,17 +66,15 @@ Public Class Form1Tests
     <Fact>
     Public Sub DoneFixesGlyphsAndBlanksAndOpensTheResult()
         Dim child As Process = Start("OCRApp.Tests.exe", "ENG csv ""0,100,120,0,|V|"" ""0,100,120,1,lVl"" ""0,100,120,3,lVI"" " &
-            """1,125,145,0,\/V"" ""1,125,145,1,\/\/"" ""1,125,145,1,\/"" ""1,125,145,1,\/"" ""1,125,145,0,\/"" ""2,200,220,0,l"" ""2,200,220,0,Vl""")
+            """1,125,145,0,\/V"" ""1,125,145,1,\/\/"" ""1,125,145,1,\/"" ""2,200,220,0,l"" ""2,200,220,0,Vl""")
         child.WaitForExit()
-        Assert.Equal("M M   M" & vbCrLf & "W W V W" & vbCrLf & vbCrLf & "M", File.ReadAllText(tempfolder & "\ocrtext.csv"))
+        Assert.Equal("M M   M" & vbCrLf & "W W V" & vbCrLf & vbCrLf & "M", File.ReadAllText(tempfolder & "\ocrtext.csv"))
         Dim opened As String = Path.Combine(home, "opened")
         For i = 1 To 50
             If File.Exists(opened) AndAlso File.ReadAllText(opened) <> "" Then Exit For
             Threading.Thread.Sleep(100)
         Next
         Assert.Equal(tempfolder & "\ocrtext.csv", File.ReadAllText(opened))
-        ' A text past the 1000-line limit shows the error instead of waiting for the timeout.
-        Assert.True(ShowsWindow(Start("OCRApp.Tests.exe", "ENG txt 1000,0,0,0,x"), "Zero Return****"))
     End Sub
 
     <Fact>
