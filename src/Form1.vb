@@ -188,7 +188,8 @@ Public Class Form1
             Dim notepadprog As New Process
             ' The file opens with the program associated with its extension.
             notepadprog.StartInfo.FileName = newfilename
-            ' Mono's shell execute never reaches xdg-open, so under Mono xdg-open is started itself; single quotes keep the backslashes of the name.
+            ' Mono's shell execute never reaches xdg-open, so under Mono xdg-open is started itself;
+            ' single quotes keep the backslashes of the name.
             If Environment.OSVersion.Platform = PlatformID.Unix Then
                 notepadprog.StartInfo.FileName = "xdg-open"
                 notepadprog.StartInfo.Arguments = "'" & newfilename & "'"
