@@ -124,7 +124,7 @@ Public Class Form1
             Dim actlist As String
             Dim lastlineindex As Integer = 0
             Dim lasttop As Integer = 9999
-            Dim lastheigth As Integer = 0
+            Dim lastheight As Integer = 0
             Dim lastlineret As Boolean = False
             For i = 0 To m_words.Count - 1
 
@@ -133,12 +133,12 @@ Public Class Form1
                     ' A gap larger than twice the previous line's height inserts one empty line
                     ' and shifts every later line down by one. Example: previous top 100, height
                     ' 20, so a new top above 140 adds a blank line.
-                    If m_words(i).Top > (lasttop + lastheigth * 2) Then
+                    If m_words(i).Top > (lasttop + lastheight * 2) Then
                         nextlinecounter = nextlinecounter + 1
                         temparray(arrayindex + 1) = ""
                     End If
                     lasttop = 9999
-                    lastheigth = 0
+                    lastheight = 0
                     lastlineret = True
                 End If
                 arrayindex = m_words(i).LineIndex + nextlinecounter
@@ -166,7 +166,7 @@ Public Class Form1
                 temparray(arrayindex) = temparray(arrayindex).Replace("\/", "V")
                 lastlineindex = m_words(i).LineIndex
                 lasttop = Math.Min(lasttop, m_words(i).Top)
-                lastheigth = Math.Max(lastheigth, m_words(i).Bottom - m_words(i).Top)
+                lastheight = Math.Max(lastheight, m_words(i).Bottom - m_words(i).Top)
                 lastlineret = False
             Next
             ' Lines never filled are Nothing and join as empty text.
