@@ -12,7 +12,7 @@ Public Class Form1
     Private Delegate Sub SetPercent(ByVal percent As Integer)
     Private img As Bitmap = Nothing
     Private languagecode As String = ""
-    Private limitedchcharacterset As String = ""
+    Private limitedcharacterset As String = ""
     Private tessdata As String = ""
     Private tempfolder As String = ""
     Private tempfile As String = ""
@@ -77,8 +77,8 @@ Public Class Form1
                 ocrtext = ""
                 Return ("General OCR error.")
             End If
-            If limitedchcharacterset <> "" Then
-                Dim charstr As String = limitedchcharacterset.Trim
+            If limitedcharacterset <> "" Then
+                Dim charstr As String = limitedcharacterset.Trim
                 If charstr <> "" Then
                     api.SetVariable("tessedit_char_whitelist", charstr)
                 End If
