@@ -185,16 +185,16 @@ Public Class Form1
             sw.Close()
             fs.Close()
             Me.Cursor = Cursors.Default
-            Dim notepadprog As New Process
+            Dim viewerprog As New Process
             ' The file opens with the program associated with its extension.
-            notepadprog.StartInfo.FileName = newfilename
+            viewerprog.StartInfo.FileName = newfilename
             ' Mono's shell execute never reaches xdg-open, so under Mono xdg-open is started itself;
             ' single quotes keep the backslashes of the name.
             If Environment.OSVersion.Platform = PlatformID.Unix Then
-                notepadprog.StartInfo.FileName = "xdg-open"
-                notepadprog.StartInfo.Arguments = "'" & newfilename & "'"
+                viewerprog.StartInfo.FileName = "xdg-open"
+                viewerprog.StartInfo.Arguments = "'" & newfilename & "'"
             End If
-            notepadprog.Start()
+            viewerprog.Start()
             Application.DoEvents()
             End
 
