@@ -170,9 +170,8 @@ Public Class Form1
                 lastlineret = False
             Next
             ' Lines never filled are Nothing and join as empty text.
-            Dim lastindex As Integer = arrayindex
             actlist = temparray(0)
-            For i = 1 To lastindex
+            For i = 1 To arrayindex
                 actlist = actlist & vbCrLf & temparray(i)
             Next
             ocrtext = actlist
